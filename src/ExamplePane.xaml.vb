@@ -14,6 +14,7 @@ Imports System.Net.NetworkInformation
 Public Class ExamplePane
 
     Dim eventSub As EventSubscription
+    Dim m_comms As PowerMILLPluginMain
     Dim OutputPath As String = ""
     Dim UserModelsPath As String = ""
     ''' <summary>
@@ -366,7 +367,7 @@ Public Class ExamplePane
                             m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).p * myconv)) + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).Pitch * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
                             m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
@@ -382,7 +383,7 @@ Public Class ExamplePane
                             m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).p * myconv)) + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).Pitch * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
                             m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
@@ -506,28 +507,28 @@ Public Class ExamplePane
 
                                 ' A zero value is not sent, so the host keeps whatever that field
                                 ' already holds.
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                             Case "Roughing"
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEEDSPEED ROW 7")
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL FEEDSPEED SELECT 1 0")
 
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                             Case "Plunge"
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEEDSPEED ROW 12")
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL FEEDSPEED SELECT 1 5")
 
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                             ' "Standard" writes the same data twice: first into the row used by
                             ' "Finishing", then into the row used by "Roughing".
@@ -535,28 +536,28 @@ Public Class ExamplePane
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEEDSPEED ROW 0")
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL FEEDSPEED SELECT 0 0")
 
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEEDSPEED ROW 7")
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL FEEDSPEED SELECT 1 0")
 
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                             ' Unknown cut types are written the same way as "Finishing".
                             Case Else
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEEDSPEED ROW 0")
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL FEEDSPEED SELECT 0 0")
 
-                                If mytool.CutData(i).ae <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).ae)) + "'")
-                                If mytool.CutData(i).ap <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).ap)) + "'")
-                                If mytool.CutData(i).S <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).S)) + "'")
-                                If mytool.CutData(i).F <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).F)) + "'")
+                                If mytool.CutData(i).AxialDepth <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; AXIAL DOC '" + Trim(Str(mytool.CutData(i).AxialDepth)) + "'")
+                                If mytool.CutData(i).RadialEngagement <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; RADIAL DOC '" + Trim(Str(mytool.CutData(i).RadialEngagement)) + "'")
+                                If mytool.CutData(i).SpindleSpeed <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; SPINDLE_SPEED_REC '" + Trim(Str(mytool.CutData(i).SpindleSpeed)) + "'")
+                                If mytool.CutData(i).FeedRate <> 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; FEED_RATE_REC '" + Trim(Str(mytool.CutData(i).FeedRate)) + "'")
 
                         End Select
 
