@@ -472,7 +472,7 @@ Public Class ExamplePane
                             m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            read_form_tool(mytool.ToolAssembly(i).ID, myconv)
                             If mytool.ToolAssembly(i).LColl > 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'") Else _
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.PartNG(i).Length * myconv)) + "'")
 
