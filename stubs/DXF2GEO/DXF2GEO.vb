@@ -37,6 +37,7 @@ Module DXF2GEO
                 If in_entities And (value = "LINE" Or value = "ARC") Then
                     entity_type = value
                     entity = New Dictionary(Of String, Double)
+                    layer = "0"
                 End If
             ElseIf code = "2" And value = "ENTITIES" Then
                 in_entities = True
