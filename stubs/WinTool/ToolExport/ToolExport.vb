@@ -27,6 +27,7 @@ Module ToolExport
     End Sub
 
     Private Sub CopyInto(file_name As String, folder As String)
+        Directory.CreateDirectory(folder)
         Dim target = Path.Combine(folder, Path.GetFileName(file_name))
         File.Copy(file_name, target, True)
         Console.WriteLine(target)
