@@ -107,6 +107,10 @@ Public Class ExamplePane
 
     Private Sub Export_Click(sender As Object, e As RoutedEventArgs)
 
+        ' As in Import_Click, a failing step does not stop the handler, so the list file is still
+        ' closed and the dialogs are switched back on.
+        On Error Resume Next
+
         ' Host dialogs stay silenced until the last lines of this handler.
         m_comms.Services.DoCommand(m_comms.Token, "DIALOGS MESSAGE OFF")
         m_comms.Services.DoCommand(m_comms.Token, "DIALOGS ERROR OFF")
@@ -288,126 +292,129 @@ Public Class ExamplePane
                     If mymetric <> "mm" And mytool.ToolAssembly(i).NonMetric = False Then myconv = 0.03937007874015748
                     If mymetric <> "mm" And mytool.ToolAssembly(i).NonMetric = True Then myconv = 1
 
+                    ' NewToolName adds a suffix when the name is taken, so importing the
+                    ' same assembly again adds a new tool instead of clashing with the
+                    ' existing one.
+                    Dim mytoolname As String = NewToolName(mytool.ToolAssembly(i).ConfiguredDescription)
+
                     ' A type name not listed here creates no tool.
                     Select Case mytool.ToolAssembly(i).ToolTypeName
                         Case "endmill"
-                            ' NewToolName adds a suffix when the name is taken, so importing the
-                            ' same assembly again adds a new tool instead of clashing with the
-                            ' existing one.
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             ' Str always writes "." as the decimal separator, whatever the Windows
                             ' locale. It also puts a leading space before non-negative numbers,
                             ' which Trim removes.
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
 
-                            ' The TOOL_ID user parameter carries the assembly ID. Export_Click
-                            ' reads it back to write the list ident.
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            ' The TOOL_ID user parameter carries the assembly ID on the tool just
+                            ' created. Export_Click reads it back to write the list ident.
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
                             ' Builds holder and shank on the active tool from the assembly's DXF,
-                            ' scaled by the same factor as the tool sizes.
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            ' scaled by the same factor as the tool sizes. A failed build deletes
+                            ' the tool, and the assembly's remaining steps are skipped.
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "ballnosed"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "tipradiused"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
 
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "drill"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "tap"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).Pitch * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "threadmill"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAP_PITCH '" + Trim(Str(mytool.ToolAssembly(i).Pitch * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "tippeddisc"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; UPPER TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius.ToString)) + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; UPPER TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
 
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
                             ' When LColl is 0 or less, the overhang comes from the PartNG length
                             ' at the same index.
                             If mytool.ToolAssembly(i).LColl > 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'") Else _
@@ -419,7 +426,7 @@ Public Class ExamplePane
                             MsgBox("Sorry!" + vbCrLf + "Offcentretip rad tools are not supported,yet!")
 
                         Case "barrel"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
@@ -427,12 +434,12 @@ Public Class ExamplePane
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; BARRELRADIUS '" + Trim(Str(mytool.PartCut(i).ZNose * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUSY  '" + Trim(Str(mytool.PartCut(i).CWidth * myconv)) + "'")
 
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
@@ -445,51 +452,51 @@ Public Class ExamplePane
                             MsgBox("Sorry!" + vbCrLf + "Taperedtipped tools are not supported,yet!")
 
                         Case "dovetail"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             ' The taper angle sent is 180 minus CMainArc, so 135 gives 45. Angles
                             ' are not unit-converted.
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TAPERANGLE '" + Trim(Str(180 - mytool.ToolAssembly(i).CMainArc)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "form"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_form_tool(mytool.ToolAssembly(i).ID, myconv)
+                            If read_form_tool(mytool.ToolAssembly(i).ID, myconv) Then Continue For
                             If mytool.ToolAssembly(i).LColl > 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'") Else _
                                 m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.PartNG(i).Length * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
                         Case "routing"
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + NewToolName(mytool.ToolAssembly(i).ConfiguredDescription) + "' " + mytool.ToolAssembly(i).ToolTypeName)
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE TOOL  '" + mytoolname + "' " + mytool.ToolAssembly(i).ToolTypeName)
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' NAME 'TOOL_ID'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytool.ToolAssembly(i).Descript + "' TYPE 'String'")
-                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytool.ToolAssembly(i).Descript + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytool.ToolAssembly(i).Descript + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' NAME 'TOOL_ID'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool '" + mytoolname + "' TYPE 'String'")
+                            m_comms.Services.DoCommand(m_comms.Token, "CREATE USERPAR tool '" + mytoolname + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT USERPAR tool  '" + mytoolname + "' 'TOOL_ID' '" + mytool.ToolAssembly(i).ID + "'")
 
-                            read_holder_new(mytool.ToolAssembly(i).ID, myconv)
-                            If mytool.ToolAssembly(i).LColl > 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + (mytool.ToolAssembly(i).LColl.ToString) + "'") Else _
-                                m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + (mytool.PartNG(i).Length.ToString) + "'")
+                            If read_holder_new(mytool.ToolAssembly(i).ID, myconv) Then Continue For
+                            If mytool.ToolAssembly(i).LColl > 0 Then m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.ToolAssembly(i).LColl * myconv)) + "'") Else _
+                                m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; OVERHANG  '" + Trim(Str(mytool.PartNG(i).Length * myconv)) + "'")
 
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; NUMBER '" + mytool.ToolAssembly(i).TNumber.ToString() + "'")
 
@@ -753,6 +760,8 @@ Public Class ExamplePane
     ''' </summary>
     Function read_holder_new(id As String, mm_in As Double) As Boolean
 
+        ' Declared outside the Try so that the Catch can close a GEO file left open.
+        Dim tSW As StreamReader = Nothing
         Try
             Dim myid As String
             Dim data As String
@@ -814,7 +823,7 @@ Public Class ExamplePane
 
                     Dim myrad As Single
 
-                    Dim tSW As New StreamReader(myid + ".GEO")
+                    tSW = New StreamReader(myid + ".GEO")
 
                     m_comms.Services.DoCommand(m_comms.Token, "ROTATE TRANSFORM FRONT")
                     m_comms.Services.DoCommand(m_comms.Token, "GRAPHICS LOCK")
@@ -950,6 +959,7 @@ Public Class ExamplePane
             Return False
         Catch ex As Exception
 
+            If tSW IsNot Nothing Then tSW.Close()
             ' Cleanup removes every temporary pattern and the active tool, so a failed profile
             ' leaves no partial tool behind.
             MsgBox("An error occured: " + ex.Message + vbCrLf + vbCrLf + "Please verify if tool is compatible with PowerMILL!", MsgBoxStyle.Critical)
@@ -973,6 +983,8 @@ Public Class ExamplePane
     ''' </summary>
     Function read_form_tool(id As String, mm_in As Double) As Boolean
 
+        ' Declared outside the Try so that the Catch can close a GEO file left open.
+        Dim tSW As StreamReader = Nothing
         Try
             Dim myid As String
             Dim data As String
@@ -1034,7 +1046,7 @@ Public Class ExamplePane
 
                     Dim myrad As Single
 
-                    Dim tSW As New StreamReader(myid + ".GEO")
+                    tSW = New StreamReader(myid + ".GEO")
 
                     m_comms.Services.DoCommand(m_comms.Token, "ROTATE TRANSFORM FRONT")
 
@@ -1155,6 +1167,7 @@ Public Class ExamplePane
             Return False
         Catch ex As Exception
 
+            If tSW IsNot Nothing Then tSW.Close()
             MsgBox("An error occured: " + ex.Message + vbCrLf + vbCrLf + "Please verify if tool is compatible with PowerMILL!", MsgBoxStyle.Critical)
             m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR FINISH CANCEL")
             m_comms.Services.DoCommand(m_comms.Token, "DELETE PATTERN 'TEMP_TOOL_3'")

@@ -15,8 +15,8 @@ Public Class tool_from_XML
     Public PartHold() As PartHold
     Public CutData() As CutData
     ''' <summary>
-    ''' This is the slot every field assignment writes to. It moves forward once per assembly and is
-    ''' not set back to zero inside loadXML.
+    ''' This is the slot every field assignment writes to. loadXML starts it at zero, and it moves
+    ''' forward once per assembly.
     ''' </summary>
     Public index As Integer = 0
     ''' <summary>
@@ -28,7 +28,7 @@ Public Class tool_from_XML
     ''' Reads the whole file once to size the arrays, then reads it again line by line to fill them.
     ''' The parser expects one name/value element per line and the section tags on lines of their
     ''' own. Failures come out as exceptions from the file readers, from strip_value or from the
-    ''' CInt, CDbl, CBool and CDate conversions.
+    ''' CInt, CDbl, CBool and date conversions.
     ''' </summary>
     Public Function loadXML(ByVal filename As String) As Boolean
         'parse the tool module format file into the various classes above.
@@ -49,6 +49,7 @@ Public Class tool_from_XML
         ReDim PartCut(count)
         ReDim PartHold(count)
         ReDim CutData(count)
+        index = 0
         Dim stream_reader As System.IO.StreamReader
         Dim strdataline As String
 
@@ -64,6 +65,11 @@ Public Class tool_from_XML
         ' This is the second pass over the same file. It must see the same "<ToolAssembly>" lines
         ' the Split counted, or index will run past the arrays sized above.
         stream_reader = New System.IO.StreamReader(filename)
+        ' Values are read with the invariant culture, a dot as decimal separator, whatever the
+        ' machine's culture, which is set back when the reading ends.
+        Dim machine_culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        Try
 
         ' Lines outside any ToolAssembly element are skipped here without being examined for
         ' fields.
@@ -73,10 +79,11 @@ Public Class tool_from_XML
             ' next line before testing anything.
             If InStr(strdataline, "<ToolAssembly>") > 0 Then
                 ToolAssemblyflg = True
-                ' The loop ends after processing the line that holds "</ToolAssembly>". If the
-                ' opening and closing tags share one line, the body never runs but index still
-                ' advances, leaving that slot at its defaults.
-                Do Until InStr(strdataline, "</ToolAssembly>") <> 0
+                ' The loop ends after processing the line that holds "</ToolAssembly>", or the
+                ' last line of a file cut off before it. If the opening and closing tags share
+                ' one line, the body never runs but index still advances, leaving that slot at
+                ' its defaults.
+                Do Until InStr(strdataline, "</ToolAssembly>") <> 0 Or stream_reader.EndOfStream
                     ' Lines read here never reach the outer While test. Because of that, a
                     ' "<ToolAssembly>" inside an open assembly does not start a new slot.
                     strdataline = stream_reader.ReadLine()
@@ -101,18 +108,14 @@ Public Class tool_from_XML
                     If InStr(strdataline, "</PartCut>") > 0 Then
                         PartCutflg = False
                     End If
-                    ' A "<CutData>" line also switches on PartCutflg, and "</CutData>" switches it
-                    ' off. Every line inside a CutData section therefore passes through the
-                    ' PartCut tests too. Any name both lists share, such as "Nr"-free names like
-                    ' "DMC", is written to CutData and to PartCut in the same slot.
+                    ' The CutData tags drive CutDataflg alone and leave PartCutflg as it is, so
+                    ' a CutData section inside a PartCut section does not end it.
                     If InStr(strdataline, "<CutData>") > 0 Then
-                        PartCutflg = True
+                        CutDataflg = True
                         ToolAssemblyflg = False
                     End If
-                    ' This clears PartCutflg even when the CutData section sits inside a PartCut
-                    ' section. In that case the remaining PartCut lines after it are not read.
                     If InStr(strdataline, "</CutData>") > 0 Then
-                        PartCutflg = False
+                        CutDataflg = False
                     End If
                     If InStr(strdataline, "<PartHold>") > 0 Then
                         PartHoldflg = True
@@ -122,9 +125,8 @@ Public Class tool_from_XML
                         PartHoldflg = False
                     End If
 
-                    ' This is the second handler for the same CutData tags. It drives CutDataflg,
-                    ' while the one above drives PartCutflg, so both flags open and close
-                    ' together.
+                    ' This is the second handler for the same CutData tags, with the same effect
+                    ' as the one above.
                     If InStr(strdataline, "<CutData>") > 0 Then
                         CutDataflg = True
                         ToolAssemblyflg = False
@@ -210,10 +212,8 @@ Public Class tool_from_XML
                             Me.ToolAssembly(index).NonMetric = CBool(strip_value(strdataline))
                         End If
                         If InStr(strdataline, "name=" & Chr(34) & "Length" & Chr(34)) > 0 Then
-                            ' CDbl, CInt and CDate parse using the current culture. The file's
-                            ' decimal separator must therefore match the machine's settings;
-                            ' otherwise a value such as "125.5" is read with a different magnitude
-                            ' or raises an exception.
+                            ' CDbl and CInt parse using the invariant culture set in loadXML,
+                            ' so "125.5" reads as 125.5 on any machine.
                             Me.ToolAssembly(index).Length = CDbl(strip_value(strdataline))
                         End If
                         If InStr(strdataline, "name=" & Chr(34) & "Coolent" & Chr(34)) > 0 Then
@@ -399,10 +399,11 @@ Public Class tool_from_XML
                         If InStr(strdataline, "name=" & Chr(34) & "ReplacedBy" & Chr(34)) > 0 Then
                             Me.ToolAssembly(index).ReplacedBy = strip_value(strdataline)
                         End If
-                        If InStr(strdataline, "name=" & Chr(34) & "MDate" & Chr(34)) > 0 Then
-                            ' CDate parses using the current culture's date format. An empty value
-                            ' reaches CDate as the text "0".
-                            Me.ToolAssembly(index).MDate = CDate(strip_value(strdataline))
+                        If InStr(strdataline, "name=" & Chr(34) & "MDate" & Chr(34)) > 0 And InStr(strdataline, "value=" & Chr(34) & Chr(34)) = 0 Then
+                            ' The date is parsed with the machine's culture, saved before loadXML
+                            ' sets the invariant one. An empty value leaves the date unset, since
+                            ' strip_value's "0" is no date.
+                            Me.ToolAssembly(index).MDate = Date.Parse(strip_value(strdataline), machine_culture)
                         End If
                         If InStr(strdataline, "name=" & Chr(34) & "Orientation" & Chr(34)) > 0 Then
                             Me.ToolAssembly(index).Orientation = CInt(strip_value(strdataline))
@@ -434,9 +435,8 @@ Public Class tool_from_XML
 
                     End If
 
-                    ' Within a CutData section, PartCutflg is also on (see the tag handling
-                    ' above). The same line can therefore set a CutData field here and a PartCut
-                    ' field further down.
+                    ' Lines within a CutData section set CutData fields only; the PartCut tests
+                    ' further down skip them.
                     If CutDataflg = True Then
 
                         ' CutData's "Nr" is read only while CutDataflg is on. The ToolAssembly
@@ -807,12 +807,10 @@ Public Class tool_from_XML
                         End If
 
                     End If
-                    ' This section is on inside "<PartCut>" and also inside "<CutData>".
-                    If PartCutflg = True Then
+                    ' This section is on inside "<PartCut>", except within a CutData section.
+                    If PartCutflg = True And CutDataflg = False Then
 
                         If InStr(strdataline, "name=" & Chr(34) & "ID" & Chr(34)) > 0 Then
-                            ' Inside a CutData section this also fires for any "ID" line, writing
-                            ' the same slot's PartCut.ID.
                             Me.PartCut(index).ID = CInt(strip_value(strdataline))
                         End If
                         If InStr(strdataline, "name=" & Chr(34) & "Descript" & Chr(34)) > 0 Then
@@ -966,7 +964,11 @@ Public Class tool_from_XML
             End If
 
         End While
-        stream_reader.Close()
+        Finally
+            ' The file is closed, and the culture set back, also when a value fails.
+            stream_reader.Close()
+            Threading.Thread.CurrentThread.CurrentCulture = machine_culture
+        End Try
 
         ' Every completed call returns False, so the result carries no success signal. Problems in
         ' the file surface as exceptions instead.

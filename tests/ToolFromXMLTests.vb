@@ -21,16 +21,25 @@ Public Class ToolFromXMLTests
 
     <Fact>
     Public Sub ImportFileWithTwoAssembliesFillsOneSlotEach()
-        Dim loaded = Load("<?xml version=""1.0""?>", "<Export>",
-            "<ToolAssembly>", Field("ToolTypeName", "endmill"), Field("ConfiguredDescription", "EM 10"),
-            Field("ID", "A-1001"), Field("DMC", "10"), Field("CLength", "22"), Field("LColl", "40"), Field("TNumber", "3"),
-            "<PartNG>", Field("Length", "60"), "</PartNG>",
-            "<PartCut>", Field("ZNose", "1.5"), Field("CWidth", "2"), "</PartCut>",
-            "<CutData>", Field("TypeOfCut", "Roughing"), Field("ap", "5"), Field("ae", "2.5"), Field("S", "8000"), Field("F", "1200"), "</CutData>",
-            "</ToolAssembly>",
-            "<ToolAssembly>", Field("ToolTypeName", "tap"), Field("ID", "1002"), Field("NonMetric", "True"), Field("p", "0.05"),
-            "<CutData>", Field("TypeOfCut", "Finishing"), Field("S", "500"), "</CutData>",
-            "</ToolAssembly>", "</Export>")
+        ' The file's values take a dot as decimal separator, also on a machine whose culture uses
+        ' a comma.
+        Dim machine_culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Dim loaded As tool_from_XML
+        Try
+            loaded = Load("<?xml version=""1.0""?>", "<Export>",
+                "<ToolAssembly>", Field("ToolTypeName", "endmill"), Field("ConfiguredDescription", "EM 10"),
+                Field("ID", "A-1001"), Field("DMC", "10"), Field("CLength", "22"), Field("LColl", "40"), Field("TNumber", "3"),
+                "<PartNG>", Field("Length", "60"), "</PartNG>",
+                "<PartCut>", Field("ZNose", "1.5"), Field("CWidth", "2"), "</PartCut>",
+                "<CutData>", Field("TypeOfCut", "Roughing"), Field("ap", "5"), Field("ae", "2.5"), Field("S", "8000"), Field("F", "1200"), "</CutData>",
+                "</ToolAssembly>",
+                "<ToolAssembly>", Field("ToolTypeName", "tap"), Field("ID", "1002"), Field("NonMetric", "True"), Field("p", "0.05"),
+                "<CutData>", Field("TypeOfCut", "Finishing"), Field("S", "500"), "</CutData>",
+                "</ToolAssembly>", "</Export>")
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = machine_culture
+        End Try
 
         Assert.Equal(1, loaded.count)
         With loaded.ToolAssembly(0)
@@ -66,23 +75,31 @@ Public Class ToolFromXMLTests
 
     <Fact>
     Public Sub SectionRulesOfTheLoader()
-        Dim loaded = Load("<ToolAssembly>", Field("ToolTypeName", "drill"), Field("Descript", ""), Field("DMC", ""), Field("CenterC", ""),
-            "<CutData>", Field("DMC", "8.5"), "</CutData>",
+        Dim loaded = Load("<ToolAssembly>", Field("ToolTypeName", "drill"), Field("Descript", ""), Field("DMC", ""), Field("CenterC", ""), Field("MDate", ""),
+            "<PartCut>", Field("DMC", "8"),
+            "<CutData>", Field("DMC", "D8 h6"), "</CutData>",
+            Field("CLength", "30"), "</PartCut>",
             Field("TNumber", "7"),
             "</ToolAssembly>")
 
-        ' A CutData section also fills PartCut's field of the same name.
-        Assert.Equal("8.5", loaded.CutData(0).DMC)
-        Assert.Equal(8.5, loaded.PartCut(0).DMC)
-        ' An empty value reads as 0 or False, and as "0" in a text field.
+        ' A CutData section, also inside a PartCut section, fills CutData alone.
+        Assert.Equal("D8 h6", loaded.CutData(0).DMC)
+        Assert.Equal(8.0, loaded.PartCut(0).DMC)
+        Assert.Equal(30.0, loaded.PartCut(0).CLength)
+        ' An empty value reads as 0 or False, as "0" in a text field, and leaves a date unset.
         Assert.Equal("0", loaded.ToolAssembly(0).Descript)
         Assert.Equal(0.0, loaded.ToolAssembly(0).DMC)
         Assert.False(loaded.ToolAssembly(0).CenterC)
+        Assert.Equal(New Date, loaded.ToolAssembly(0).MDate)
         ' An assembly-level field after a child section is ignored.
         Assert.Equal(0, loaded.ToolAssembly(0).TNumber)
 
         ' A file with no assembly gives count -1.
         Assert.Equal(-1, Load("<Export>", "</Export>").count)
+        ' An assembly cut off before its closing tag keeps what was read.
+        Dim truncated = Task.Run(Function() Load("<ToolAssembly>", Field("ToolTypeName", "tap")))
+        Assert.True(truncated.Wait(10000))
+        Assert.Equal("tap", truncated.Result.ToolAssembly(0).ToolTypeName)
     End Sub
 
     <Fact>
