@@ -622,7 +622,7 @@ Public Class ExamplePane
     ''' </summary>
     Function read_holder(id As String) As Boolean
 
-        Dim myid As String
+        Dim mydxf As String
         Dim data As String
 
         'XY From
@@ -639,11 +639,11 @@ Public Class ExamplePane
 
         ' The profile is named after the assembly ID inside the user-models folder. The helper
         ' writes its GEO output next to it, as the same name plus ".GEO".
-        myid = UserModelsPath + "\" + id + ".dxf"
+        mydxf = UserModelsPath + "\" + id + ".dxf"
 
-        If myid <> "" Then
+        If mydxf <> "" Then
 
-            Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + myid + " " + "-g " + myid + ".GEO")
+            Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
             Dim Myproc As Process
 
             Myproc = New Process
@@ -655,7 +655,7 @@ Public Class ExamplePane
             Dim myrad As Single
 
 
-            Dim tSW As New StreamReader(myid + ".GEO")
+            Dim georeader As New StreamReader(mydxf + ".GEO")
 
             ' GRAPHICS LOCK holds redraws while the curve is built; it is released after the
             ' holder is created.
@@ -665,23 +665,23 @@ Public Class ExamplePane
             m_comms.Services.DoCommand(m_comms.Token, "RENAME PATTERN ; 'TEMP_TOOL'")
             m_comms.Services.DoCommand(m_comms.Token, "EDIT PATTERN 'TEMP_TOOL' CURVEEDITOR START")
             Dim ctrl As Byte = 0
-            Do While Not tSW.EndOfStream
+            Do While Not georeader.EndOfStream
 
-                data = tSW.ReadLine()
+                data = georeader.ReadLine()
                 ' Only entities whose header line is exactly TYPE=1 or TYPE=2 are read, each up to
                 ' its ENDEntity line.
                 If data = "TYPE=1" Or data = "TYPE=2" Then
 
-                    Dim myarc As Boolean = False
+                    Dim myentityend As Boolean = False
                     Dim myline As Boolean = True
 
                     ' Straight lines carry no RAD= line, so -1 marks a line and any other value an
                     ' arc.
                     myrad = -1
 
-                    Do While Not myarc
+                    Do While Not myentityend
 
-                        data = tSW.ReadLine()
+                        data = georeader.ReadLine()
 
                         ' Profile X is negated and Y kept. Points are sent as "Y 0 X", which puts
                         ' the profile's Y on the host X axis and its negated X on the host Z axis.
@@ -698,7 +698,7 @@ Public Class ExamplePane
 
                         If InStr(data, "RAD=") > 0 Then myrad = Val(Mid(data, 5))
 
-                        If InStr(data, "ENDEntity") > 0 Then myarc = True
+                        If InStr(data, "ENDEntity") > 0 Then myentityend = True
                         If InStr(data, "ISCUT=1") > 0 Then myline = False
 
                     Loop
@@ -738,7 +738,7 @@ Public Class ExamplePane
                 End If
 
             Loop
-            tSW.Close()
+            georeader.Close()
 
             m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR FINISH ACCEPT")
             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; HOLDERFROM PATTERN 'TEMP_TOOL'")
@@ -761,17 +761,17 @@ Public Class ExamplePane
     Function read_holder_new(id As String, mm_in As Double) As Boolean
 
         ' Declared outside the Try so that the Catch can close a GEO file left open.
-        Dim tSW As StreamReader = Nothing
+        Dim georeader As StreamReader = Nothing
         Try
-            Dim myid As String
+            Dim mydxf As String
             Dim data As String
             Dim mylinetyp As String
             Dim mytempnames As String
 
             ' Pass 1 stores its segments at indexes 1 to 20. A 21st ISCUT=1 entity throws and ends
             ' in the Catch.
-            Dim mytypes(20, 3) As Double
-            Dim wereplaysomething As Boolean
+            Dim mysegments(20, 3) As Double
+            Dim insidetipradius As Boolean
 
             'XY From
             Dim x1 As Single
@@ -787,14 +787,14 @@ Public Class ExamplePane
             ' Starts at 0 and is raised only in pass 1, so it never goes below 0.
             Dim maxtipradius As Double
 
-            myid = UserModelsPath + "\" + id + ".dxf"
+            mydxf = UserModelsPath + "\" + id + ".dxf"
 
-            If myid <> "" Then
+            If mydxf <> "" Then
 
                 mylinetyp = ""
                 mytempnames = ""
 
-                wereplaysomething = False
+                insidetipradius = False
 
                 ' The DXF is converted again on every pass and the GEO file is reread from the
                 ' start. Patterns are named after the pass number.
@@ -812,7 +812,7 @@ Public Class ExamplePane
                         mylinetyp = "ISCUT=3"
                     End If
 
-                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + myid + " " + "-g " + myid + ".GEO")
+                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
                     Dim Myproc As Process
 
                     Myproc = New Process
@@ -823,7 +823,7 @@ Public Class ExamplePane
 
                     Dim myrad As Single
 
-                    tSW = New StreamReader(myid + ".GEO")
+                    georeader = New StreamReader(mydxf + ".GEO")
 
                     m_comms.Services.DoCommand(m_comms.Token, "ROTATE TRANSFORM FRONT")
                     m_comms.Services.DoCommand(m_comms.Token, "GRAPHICS LOCK")
@@ -835,19 +835,19 @@ Public Class ExamplePane
                     ' ctrl is a Byte, so more than 255 drawn entities in one pass overflow and end
                     ' in the Catch.
                     Dim ctrl As Byte = 0
-                    Do While Not tSW.EndOfStream
+                    Do While Not georeader.EndOfStream
 
-                        data = tSW.ReadLine()
+                        data = georeader.ReadLine()
                         If data = "TYPE=1" Or data = "TYPE=2" Then
 
-                            Dim myarc As Boolean = False
+                            Dim myentityend As Boolean = False
                             Dim myline As Boolean = False
 
                             myrad = -1
 
-                            Do While Not myarc
+                            Do While Not myentityend
 
-                                data = tSW.ReadLine()
+                                data = georeader.ReadLine()
 
                                 ' Values are scaled by mm_in as they are read, so the profile ends
                                 ' in the project's units. X is negated as in read_holder.
@@ -864,7 +864,7 @@ Public Class ExamplePane
 
                                 If InStr(data, "RAD=") > 0 Then myrad = Val(Mid(data, 5)) * mm_in
 
-                                If InStr(data, "ENDEntity") > 0 Then myarc = True
+                                If InStr(data, "ENDEntity") > 0 Then myentityend = True
                                 ' An entity belongs to this pass only if one of its lines equals
                                 ' the pass's ISCUT text exactly.
                                 If data = mylinetyp Then myline = True
@@ -875,10 +875,10 @@ Public Class ExamplePane
 
                                 ctrl = ctrl + 1
                                 If i = 1 Then
-                                    mytypes(ctrl, 0) = x1
-                                    mytypes(ctrl, 1) = x2
-                                    mytypes(ctrl, 2) = y1
-                                    mytypes(ctrl, 3) = y2
+                                    mysegments(ctrl, 0) = x1
+                                    mysegments(ctrl, 1) = x2
+                                    mysegments(ctrl, 2) = y1
+                                    mysegments(ctrl, 3) = y2
 
                                     ' maxtipradius ends as the largest X of any pass-1 endpoint.
                                     If x1 > maxtipradius Then maxtipradius = x1
@@ -890,7 +890,7 @@ Public Class ExamplePane
                                     ' not drawn, and a segment crossing it is cut at that X. Only
                                     ' the X moves: with maxtipradius 5, a segment from X 3 to X 8
                                     ' is drawn from X 5 to X 8 with both Y values unchanged.
-                                    If x1 <= maxtipradius And x2 <= maxtipradius Then wereplaysomething = True
+                                    If x1 <= maxtipradius And x2 <= maxtipradius Then insidetipradius = True
 
                                     If x1 < maxtipradius And x2 > maxtipradius Then x1 = maxtipradius
                                     If x1 > maxtipradius And x2 < maxtipradius Then x2 = maxtipradius
@@ -901,7 +901,7 @@ Public Class ExamplePane
 
                                     If myrad = -1 Then
 
-                                        If wereplaysomething = False Or i <> 2 Then
+                                        If insidetipradius = False Or i <> 2 Then
                                             ' Zero-length lines are not sent to the curve editor.
                                             If Math.Abs(x1 - x2) > 0 Or Math.Abs(y1 - y2) > 0 Then
                                                 m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR MODE LINE_SINGLE") ' Acrescentei o single, Esta "accao" como deve se fazer
@@ -912,7 +912,7 @@ Public Class ExamplePane
 
                                     Else
 
-                                        If wereplaysomething = False Or i <> 2 Then
+                                        If insidetipradius = False Or i <> 2 Then
                                             ' Arcs are entered as centre, start and end point, in
                                             ' that order.
                                             m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR MODE ARC_CENTRE")
@@ -924,7 +924,7 @@ Public Class ExamplePane
                                     End If
                                     ' Reset for each entity so one skipped shank segment does not
                                     ' suppress the next.
-                                    wereplaysomething = False
+                                    insidetipradius = False
                                 End If
 
                             End If
@@ -932,7 +932,7 @@ Public Class ExamplePane
                         End If
 
                     Loop
-                    tSW.Close()
+                    georeader.Close()
 
                     ' Merging joins the drawn segments into one curve before it is accepted.
                     m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR SELECT ALL")
@@ -959,7 +959,7 @@ Public Class ExamplePane
             Return False
         Catch ex As Exception
 
-            If tSW IsNot Nothing Then tSW.Close()
+            If georeader IsNot Nothing Then georeader.Close()
             ' Cleanup removes every temporary pattern and the active tool, so a failed profile
             ' leaves no partial tool behind.
             MsgBox("An error occured: " + ex.Message + vbCrLf + vbCrLf + "Please verify if tool is compatible with PowerMILL!", MsgBoxStyle.Critical)
@@ -984,16 +984,16 @@ Public Class ExamplePane
     Function read_form_tool(id As String, mm_in As Double) As Boolean
 
         ' Declared outside the Try so that the Catch can close a GEO file left open.
-        Dim tSW As StreamReader = Nothing
+        Dim georeader As StreamReader = Nothing
         Try
-            Dim myid As String
+            Dim mydxf As String
             Dim data As String
             Dim mylinetyp As String
             Dim mycolor As String
             Dim mytempnames As String
 
-            Dim mytypes(20, 3) As Double
-            Dim wereplaysomething As Boolean
+            Dim mysegments(20, 3) As Double
+            Dim insidetipradius As Boolean
 
 
             'XY From
@@ -1008,15 +1008,15 @@ Public Class ExamplePane
             Dim midx As Single
             Dim midy As Single
             Dim maxtipradius As Double
-            myid = UserModelsPath + "\" + id + ".dxf"
+            mydxf = UserModelsPath + "\" + id + ".dxf"
 
-            If myid <> "" Then
+            If mydxf <> "" Then
 
                 mylinetyp = ""
                 mycolor = ""
                 mytempnames = ""
 
-                wereplaysomething = False
+                insidetipradius = False
 
                 For i = 1 To 3
 
@@ -1035,7 +1035,7 @@ Public Class ExamplePane
                         mycolor = "0 0 1"
                     End If
 
-                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + myid + " " + "-g " + myid + ".GEO")
+                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
                     Dim Myproc As Process
 
                     Myproc = New Process
@@ -1046,7 +1046,7 @@ Public Class ExamplePane
 
                     Dim myrad As Single
 
-                    tSW = New StreamReader(myid + ".GEO")
+                    georeader = New StreamReader(mydxf + ".GEO")
 
                     m_comms.Services.DoCommand(m_comms.Token, "ROTATE TRANSFORM FRONT")
 
@@ -1056,19 +1056,19 @@ Public Class ExamplePane
                     m_comms.Services.DoCommand(m_comms.Token, "EDIT PATTERN ; CURVEEDITOR START")
 
                     Dim ctrl As Byte = 0
-                    Do While Not tSW.EndOfStream
+                    Do While Not georeader.EndOfStream
 
-                        data = tSW.ReadLine()
+                        data = georeader.ReadLine()
                         If data = "TYPE=1" Or data = "TYPE=2" Then
 
-                            Dim myarc As Boolean = False
+                            Dim myentityend As Boolean = False
                             Dim myline As Boolean = False
 
                             myrad = -1
 
-                            Do While Not myarc
+                            Do While Not myentityend
 
-                                data = tSW.ReadLine()
+                                data = georeader.ReadLine()
 
                                 If InStr(data, "P1X=") > 0 Then x1 = Val(Mid(data, 5)) * -1 * mm_in
                                 If InStr(data, "P2X=") > 0 Then x2 = Val(Mid(data, 5)) * -1 * mm_in
@@ -1083,7 +1083,7 @@ Public Class ExamplePane
 
                                 If InStr(data, "RAD=") > 0 Then myrad = Val(Mid(data, 5)) * mm_in
 
-                                If InStr(data, "ENDEntity") > 0 Then myarc = True
+                                If InStr(data, "ENDEntity") > 0 Then myentityend = True
                                 If data = mylinetyp Then myline = True
 
                             Loop
@@ -1092,17 +1092,17 @@ Public Class ExamplePane
 
                                 ctrl = ctrl + 1
                                 If i = 1 Then
-                                    mytypes(ctrl, 0) = x1
-                                    mytypes(ctrl, 1) = x2
-                                    mytypes(ctrl, 2) = y1
-                                    mytypes(ctrl, 3) = y2
+                                    mysegments(ctrl, 0) = x1
+                                    mysegments(ctrl, 1) = x2
+                                    mysegments(ctrl, 2) = y1
+                                    mysegments(ctrl, 3) = y2
 
                                     If x1 > maxtipradius Then maxtipradius = x1
                                     If x2 > maxtipradius Then maxtipradius = x2
                                 End If
 
                                 If i = 2 Then
-                                    If x1 <= maxtipradius And x2 <= maxtipradius Then wereplaysomething = True
+                                    If x1 <= maxtipradius And x2 <= maxtipradius Then insidetipradius = True
 
                                     If x1 < maxtipradius And x2 > maxtipradius Then x1 = maxtipradius
                                     If x1 > maxtipradius And x2 < maxtipradius Then x2 = maxtipradius
@@ -1113,7 +1113,7 @@ Public Class ExamplePane
 
                                     If myrad = -1 Then
 
-                                        If wereplaysomething = False Or i <> 2 Then
+                                        If insidetipradius = False Or i <> 2 Then
                                             If Math.Abs(x1 - x2) > 0 Or Math.Abs(y1 - y2) > 0 Then
                                                 m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR MODE LINE_SINGLE") ' Acrescentei o single, Esta "accao" como deve se fazer
                                                 m_comms.Services.DoCommand(m_comms.Token, "MODE COORDINPUT COORDINATES " + Str(y1) + " 0" + Str(x1))
@@ -1124,7 +1124,7 @@ Public Class ExamplePane
 
                                     Else
 
-                                        If wereplaysomething = False Or i <> 2 Then
+                                        If insidetipradius = False Or i <> 2 Then
                                             m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR MODE ARC_CENTRE")
                                             m_comms.Services.DoCommand(m_comms.Token, "MODE COORDINPUT COORDINATES " + Str(midy) + " 0" + Str(midx))
                                             m_comms.Services.DoCommand(m_comms.Token, "MODE COORDINPUT COORDINATES " + Str(y1) + " 0" + Str(x1))
@@ -1132,7 +1132,7 @@ Public Class ExamplePane
                                         End If
 
                                     End If
-                                    wereplaysomething = False
+                                    insidetipradius = False
                                 End If
 
                             End If
@@ -1140,7 +1140,7 @@ Public Class ExamplePane
                         End If
 
                     Loop
-                    tSW.Close()
+                    georeader.Close()
 
                     m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR SELECT ALL")
                     m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR MERGE SELECTED")
@@ -1167,7 +1167,7 @@ Public Class ExamplePane
             Return False
         Catch ex As Exception
 
-            If tSW IsNot Nothing Then tSW.Close()
+            If georeader IsNot Nothing Then georeader.Close()
             MsgBox("An error occured: " + ex.Message + vbCrLf + vbCrLf + "Please verify if tool is compatible with PowerMILL!", MsgBoxStyle.Critical)
             m_comms.Services.DoCommand(m_comms.Token, "CURVEEDITOR FINISH CANCEL")
             m_comms.Services.DoCommand(m_comms.Token, "DELETE PATTERN 'TEMP_TOOL_3'")
