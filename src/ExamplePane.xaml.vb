@@ -766,7 +766,6 @@ Public Class ExamplePane
             Dim mydxf As String
             Dim data As String
             Dim mylinetyp As String
-            Dim mytempnames As String
 
             ' Pass 1 stores its segments at indexes 1 to 20. A 21st ISCUT=1 entity throws and ends
             ' in the Catch.
@@ -792,7 +791,6 @@ Public Class ExamplePane
             If mydxf <> "" Then
 
                 mylinetyp = ""
-                mytempnames = ""
 
                 insidetipradius = False
 
@@ -990,7 +988,6 @@ Public Class ExamplePane
             Dim data As String
             Dim mylinetyp As String
             Dim mycolor As String
-            Dim mytempnames As String
 
             Dim mysegments(20, 3) As Double
             Dim insidetipradius As Boolean
@@ -1014,7 +1011,6 @@ Public Class ExamplePane
 
                 mylinetyp = ""
                 mycolor = ""
-                mytempnames = ""
 
                 insidetipradius = False
 
