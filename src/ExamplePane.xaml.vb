@@ -430,7 +430,7 @@ Public Class ExamplePane
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; DIAMETER '" + Trim(Str(mytool.ToolAssembly(i).DMC * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; LENGTH '" + Trim(Str(mytool.ToolAssembly(i).CLength * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
-                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; UPPER TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius.ToString * myconv)) + "'")
+                            m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; UPPER TIPRADIUS '" + Trim(Str(mytool.ToolAssembly(i).CRadius * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; BARRELRADIUS '" + Trim(Str(mytool.PartCut(i).ZNose * myconv)) + "'")
                             m_comms.Services.DoCommand(m_comms.Token, "EDIT TOOL ; TIPRADIUSY  '" + Trim(Str(mytool.PartCut(i).CWidth * myconv)) + "'")
 
