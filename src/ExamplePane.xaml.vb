@@ -281,7 +281,7 @@ Public Class ExamplePane
                 ' "mm" counts as metric; any other unit text is handled as inch.
                 mymetric = Left(mymetric, Len(mymetric) - 2)
 
-                For i = 0 To mytool.count
+                For i = 0 To mytool.last_index
 
                     ' Exactly one of the four tests matches, so myconv is set afresh for every
                     ' assembly. Inch data coming into a metric project is multiplied by 25.4, and

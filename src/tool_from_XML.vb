@@ -21,9 +21,9 @@ Public Class tool_from_XML
     Public index As Integer = 0
     ''' <summary>
     ''' Holds the highest valid slot, not the number of assemblies. For example, a file with 3
-    ''' assemblies gives count = 2, and a file with none gives -1.
+    ''' assemblies gives last_index = 2, and a file with none gives -1.
     ''' </summary>
-    Public count As Integer = 0
+    Public last_index As Integer = 0
     ''' <summary>
     ''' Reads the whole file once to size the arrays, then reads it again line by line to fill them.
     ''' The parser expects one name/value element per line and the section tags on lines of their
@@ -39,16 +39,16 @@ Public Class tool_from_XML
         ' "<ToolAssembly>" give 4 pieces with UBound 3. The match is on the exact literal, so the
         ' opening tag must appear with no attributes and in this case.
         Dim s() As String = Split(input$, "<ToolAssembly>")
-        ' UBound of the pieces equals the number of assemblies. Subtracting one makes count the
-        ' last index, so ReDim(count) creates exactly one slot per assembly.
-        count = UBound(s) - 1
-        ' ReDim with count = -1 gives zero-length arrays, which is what an empty file produces.
-        ' The line loop then never enters an assembly.
-        ReDim ToolAssembly(count)
-        ReDim PartNG(count)
-        ReDim PartCut(count)
-        ReDim PartHold(count)
-        ReDim CutData(count)
+        ' UBound of the pieces equals the number of assemblies. Subtracting one gives the last
+        ' index, so ReDim(last_index) creates exactly one slot per assembly.
+        last_index = UBound(s) - 1
+        ' ReDim with last_index = -1 gives zero-length arrays, which is what an empty file
+        ' produces. The line loop then never enters an assembly.
+        ReDim ToolAssembly(last_index)
+        ReDim PartNG(last_index)
+        ReDim PartCut(last_index)
+        ReDim PartHold(last_index)
+        ReDim CutData(last_index)
         index = 0
         Dim stream_reader As System.IO.StreamReader
         Dim strdataline As String

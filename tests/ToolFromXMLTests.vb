@@ -41,7 +41,7 @@ Public Class ToolFromXMLTests
             Threading.Thread.CurrentThread.CurrentCulture = machine_culture
         End Try
 
-        Assert.Equal(1, loaded.count)
+        Assert.Equal(1, loaded.last_index)
         With loaded.ToolAssembly(0)
             Assert.Equal("endmill", .ToolTypeName)
             Assert.Equal("EM 10", .ConfiguredDescription)
@@ -94,8 +94,8 @@ Public Class ToolFromXMLTests
         ' An assembly-level field after a child section is ignored.
         Assert.Equal(0, loaded.ToolAssembly(0).TNumber)
 
-        ' A file with no assembly gives count -1.
-        Assert.Equal(-1, Load("<Export>", "</Export>").count)
+        ' A file with no assembly gives last_index -1.
+        Assert.Equal(-1, Load("<Export>", "</Export>").last_index)
         ' An assembly cut off before its closing tag keeps what was read.
         Dim truncated = Task.Run(Function() Load("<ToolAssembly>", Field("ToolTypeName", "tap")))
         Assert.True(truncated.Wait(10000))
