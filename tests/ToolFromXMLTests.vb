@@ -2,7 +2,7 @@ Imports System.IO
 Imports PowerMILLWinToolInterface
 Imports Xunit
 
-' The Import job reads the tool database's exchange file with tool_from_XML; these tests write
+' Import reads the tool database's exchange file with tool_from_XML; these tests write
 ' small files in that form and load them.
 Public Class ToolFromXMLTests
 
