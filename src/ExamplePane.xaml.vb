@@ -167,10 +167,10 @@ Public Class ExamplePane
                 tool = Left(tool, Len(tool) - 2)
 
 
-                Dim myval As Double
+                Dim mytotaltime As Double
 
                 ' Reset for each tool so the previous tool's time is not carried over.
-                myval = 0
+                mytotaltime = 0
 
                 For Each mytp In m_comms.Services.Project.Toolpaths
 
@@ -186,15 +186,15 @@ Public Class ExamplePane
 
                     If mytpresult = tl.name Then
 
-                        Dim mytpresult1 As String = ""
+                        Dim mytptime As String = ""
 
-                        m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').statistics.totaltime " + Chr(34) + "", mytpresult1)
+                        m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').statistics.totaltime " + Chr(34) + "", mytptime)
 
                         ' Mid drops the first 7 characters of the reply. Val then reads the
                         ' leading number, ignores anything after it, and gives 0 when no number is
                         ' found.
-                        mytpresult1 = Mid(mytpresult1, 8)
-                        myval = myval + Val(mytpresult1)
+                        mytptime = Mid(mytptime, 8)
+                        mytotaltime = mytotaltime + Val(mytptime)
 
                     End If
 
@@ -203,7 +203,7 @@ Public Class ExamplePane
                 ' Tools that no toolpath uses, or whose total is 0, are left out of the list.
                 ' Times get two decimals: 12.3 and 3.1 summed give "15.40". The fields between the
                 ' ident and the time are written as bare semicolons.
-                If myval > 0 Then Sw.WriteLine(tool + ";;;;;;;;;;;;" + Format(myval, "0.00"))
+                If mytotaltime > 0 Then Sw.WriteLine(tool + ";;;;;;;;;;;;" + Format(mytotaltime, "0.00"))
 
             End If
 
