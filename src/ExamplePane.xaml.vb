@@ -179,7 +179,7 @@ Public Class ExamplePane
                     ' The reply wraps the tool name. Mid drops its first 9 characters and Left its
                     ' last 4, leaving the bare name to compare with tl.name. Changing the PRINT
                     ' PAR text changes these offsets.
-                    m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').tool.identifier " + Chr(34) + "", mytpresult)
+                    m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').tool.identifier " + Chr(34), mytpresult)
 
                     mytpresult = Mid(mytpresult, 10)
                     mytpresult = Left(mytpresult, Len(mytpresult) - 4)
@@ -188,7 +188,7 @@ Public Class ExamplePane
 
                         Dim mytptime As String = ""
 
-                        m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').statistics.totaltime " + Chr(34) + "", mytptime)
+                        m_comms.Services.DoCommandEx(m_comms.Token, "PRINT PAR " + Chr(34) + "ENTITY('TOOLPATH','" + mytp.name + "').statistics.totaltime " + Chr(34), mytptime)
 
                         ' Mid drops the first 7 characters of the reply. Val then reads the
                         ' leading number, ignores anything after it, and gives 0 when no number is
@@ -643,7 +643,7 @@ Public Class ExamplePane
 
         If mydxf <> "" Then
 
-            Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
+            Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " -g " + mydxf + ".GEO")
             Dim Myproc As Process
 
             Myproc = New Process
@@ -810,7 +810,7 @@ Public Class ExamplePane
                         mylinetyp = "ISCUT=3"
                     End If
 
-                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
+                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " -g " + mydxf + ".GEO")
                     Dim Myproc As Process
 
                     Myproc = New Process
@@ -1031,7 +1031,7 @@ Public Class ExamplePane
                         mycolor = "0 0 1"
                     End If
 
-                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " " + "-g " + mydxf + ".GEO")
+                    Dim Myprocinfo As New ProcessStartInfo(PluginPath + "WT-DXF2GEOApp.exe", "-d " + mydxf + " -g " + mydxf + ".GEO")
                     Dim Myproc As Process
 
                     Myproc = New Process
